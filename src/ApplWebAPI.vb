@@ -32,6 +32,38 @@ Public Class ApplWebAPI
             Return rtnData
         End Using
     End Function
+    Public Function GetSearchResult(ByVal id As Integer?, ByVal kihon1 As String, ByVal kihon2 As String, ByVal kihon3 As String, ByVal kihon4 As String) As List(Of clsSearchResult)
+        Using db As New WebAPIEntities
+            Dim kihon As IQueryable(Of KIHON_DATA) = db.KIHON_DATA
+            If id.HasValue Then kihon = kihon.Where(Function(k) k.KIHON_SEQ = id.Value)
+            If Not String.IsNullOrEmpty(kihon1) Then kihon = kihon.Where(Function(k) k.KIHON1.Contains(kihon1))
+            If Not String.IsNullOrEmpty(kihon2) Then kihon = kihon.Where(Function(k) k.KIHON2.Contains(kihon2))
+            If Not String.IsNullOrEmpty(kihon3) Then kihon = kihon.Where(Function(k) k.KIHON3.Contains(kihon3))
+            If Not String.IsNullOrEmpty(kihon4) Then kihon = kihon.Where(Function(k) k.KIHON4.Contains(kihon4))
+
+            '明細のない基本も1行になる。
+            Dim rows = From k In kihon
+                       Group Join m In db.MEISAI_DATA On k.KIHON_SEQ Equals m.KIHON_SEQ Into meisai = Group
+                       From m In meisai.DefaultIfEmpty
+                       Order By k.KIHON_SEQ, m.MEISAI_SEQ
+                       Select k, MEISAI_SEQ = CType(m.MEISAI_SEQ, Integer?)
+
+            Dim rtnData As New List(Of clsSearchResult)
+            For Each r In rows
+                Dim clsS As New clsSearchResult
+                With clsS
+                    .KIHON_SEQ = r.k.KIHON_SEQ
+                    .MEISAI_SEQ = r.MEISAI_SEQ
+                    .KIHON1 = r.k.KIHON1
+                    .KIHON2 = r.k.KIHON2
+                    .KIHON3 = r.k.KIHON3
+                    .KIHON4 = r.k.KIHON4
+                End With
+                rtnData.Add(clsS)
+            Next
+            Return rtnData
+        End Using
+    End Function
     Public Sub PostData(ByVal cls As clsKihonData)
         Using tran As New Transactions.TransactionScope
             Using db As New WebAPIEntities
