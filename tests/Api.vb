@@ -16,6 +16,10 @@ Public Module Api
         Return JsonDocument.Parse(res.Content.ReadAsStringAsync().Result).RootElement
     End Function
 
+    Public Function LinesOf(ByVal id As Integer) As JsonElement
+        Return GetJson($"api/RestService/{id}").GetProperty("MEISAI")
+    End Function
+
     Public Function Search(Optional ByVal id As String = "", Optional ByVal kihon1 As String = "") As JsonElement
         Return GetJson($"api/RestService?id={id}&kihon1={kihon1}&kihon2=&kihon3=&kihon4=")
     End Function

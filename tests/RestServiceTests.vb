@@ -12,7 +12,7 @@ Public Class RestServiceTests
     Public Sub GetByIdGivesMasterWithOnlyItsLines()
         Dim id = PostNew(Unique(), "a", "b", "c")
         PostNew(Unique(), "other")
-        Dim meisai = GetJson($"api/RestService/{id}").GetProperty("MEISAI")
+        Dim meisai = LinesOf(id)
         Assert.Equal({"a", "b", "c"}, Texts(meisai, "MEISAI1"))
         Assert.All(Texts(meisai, "KIHON_SEQ"), Sub(k) Assert.Equal(id.ToString(), k))
     End Sub
@@ -20,7 +20,7 @@ Public Class RestServiceTests
     <Fact>
     Public Sub PutAddsModifiesAndDeletesLinesByStatus()
         Dim id = PostNew(Unique(), "a", "b", "c")
-        Dim seqs = Texts(GetJson($"api/RestService/{id}").GetProperty("MEISAI"), "MEISAI_SEQ")
+        Dim seqs = Texts(LinesOf(id), "MEISAI_SEQ")
         Dim body = New With {.KIHON_SEQ = id, .KIHON1 = "changed", .MEISAI = New Object() {
             New With {.STATUS = "ADD", .MEISAI1 = "d"},
             New With {.STATUS = "MOD", .KIHON_SEQ = id, .MEISAI_SEQ = CInt(seqs(0)), .MEISAI1 = "a2"},
@@ -34,7 +34,7 @@ Public Class RestServiceTests
     <Fact>
     Public Sub DeleteRemovesMasterAndLines()
         Dim id = PostNew(Unique(), "a")
-        Dim seq = CInt(Texts(GetJson($"api/RestService/{id}").GetProperty("MEISAI"), "MEISAI_SEQ")(0))
+        Dim seq = CInt(Texts(LinesOf(id), "MEISAI_SEQ")(0))
         Assert.Equal(HttpStatusCode.NoContent, Send("DELETE", $"api/RestService/{id}").StatusCode)
         Assert.Equal(0, Search(id:=id).GetArrayLength())
         ' A line that is gone can't be modified: the PUT fails.
@@ -50,7 +50,7 @@ Public Class RestServiceTests
         Dim rows = Search(kihon1:=kihon1)
         Assert.Equal({id.ToString(), id.ToString()}, Texts(rows, "KIHON_SEQ"))
         Assert.Equal({kihon1, kihon1}, Texts(rows, "KIHON1"))
-        Assert.Equal(Texts(GetJson($"api/RestService/{id}").GetProperty("MEISAI"), "MEISAI_SEQ"), Texts(rows, "MEISAI_SEQ"))
+        Assert.Equal(Texts(LinesOf(id), "MEISAI_SEQ"), Texts(rows, "MEISAI_SEQ"))
     End Sub
 
     <Fact>
