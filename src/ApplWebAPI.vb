@@ -4,6 +4,7 @@ Public Class ApplWebAPI
     Public Function GetData(ByVal id As Integer) As clsKihonData
         Using db As New WebAPIEntities
             Dim kihon1 As KIHON_DATA = db.KIHON_DATA.Where(Function(k) k.KIHON_SEQ = id).FirstOrDefault
+            If kihon1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
             Dim meisai As IOrderedQueryable(Of MEISAI_DATA) = db.MEISAI_DATA.Where(Function(m) m.KIHON_SEQ = id).OrderBy(Function(m) m.MEISAI_SEQ)
 
             Dim rtnData As New clsKihonData
@@ -78,7 +79,7 @@ Public Class ApplWebAPI
                 db.SaveChanges()
 
                 Dim id As Integer = kihon1.KIHON_SEQ
-                For Each m As clsMeisaiData In cls.MEISAI
+                For Each m As clsMeisaiData In If(cls.MEISAI, New List(Of clsMeisaiData))
                     Dim meisai1 As New MEISAI_DATA
                     With meisai1
                         .KIHON_SEQ = id
@@ -101,13 +102,14 @@ Public Class ApplWebAPI
                 'HEADER
                 Dim kihon1 As New KIHON_DATA
                 kihon1 = db.KIHON_DATA.Where(Function(k) k.KIHON_SEQ = cls.KIHON_SEQ).FirstOrDefault
+                If kihon1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
                 kihon1.KIHON1 = cls.KIHON1
                 kihon1.KIHON2 = cls.KIHON2
                 kihon1.KIHON3 = cls.KIHON3
                 kihon1.KIHON4 = cls.KIHON4
 
                 '明細。
-                For Each m As clsMeisaiData In cls.MEISAI
+                For Each m As clsMeisaiData In If(cls.MEISAI, New List(Of clsMeisaiData))
                     Dim meisai1 As New MEISAI_DATA
                     If m.STATUS = "ADD" Then
                         meisai1 = New MEISAI_DATA
@@ -121,6 +123,7 @@ Public Class ApplWebAPI
                         db.MEISAI_DATA.Add(meisai1)
                     ElseIf m.STATUS = "MOD" Then
                         meisai1 = db.MEISAI_DATA.Where(Function(m1) m1.KIHON_SEQ = m.KIHON_SEQ AndAlso m1.MEISAI_SEQ = m.MEISAI_SEQ).FirstOrDefault
+                        If meisai1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
 
                         meisai1.MEISAI1 = m.MEISAI1
                         meisai1.MEISAI2 = m.MEISAI2
@@ -128,6 +131,7 @@ Public Class ApplWebAPI
                         meisai1.MEISAI4 = m.MEISAI4
                     Else
                         meisai1 = db.MEISAI_DATA.Where(Function(m1) m1.KIHON_SEQ = m.KIHON_SEQ AndAlso m1.MEISAI_SEQ = m.MEISAI_SEQ).FirstOrDefault
+                        If meisai1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
                         db.MEISAI_DATA.Remove(meisai1)
                     End If
                 Next
@@ -140,6 +144,7 @@ Public Class ApplWebAPI
         Using tran As New Transactions.TransactionScope
             Using db As New WebAPIEntities
                 Dim kihon1 As KIHON_DATA = db.KIHON_DATA.Where(Function(k) k.KIHON_SEQ = id).FirstOrDefault
+                If kihon1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
                 db.KIHON_DATA.Remove(kihon1)
 
                 Dim meisai As IOrderedQueryable(Of MEISAI_DATA) = db.MEISAI_DATA.Where(Function(m) m.KIHON_SEQ = id).OrderBy(Function(m) m.MEISAI_SEQ)

@@ -6,6 +6,10 @@ Public Class RestServiceTests
         Assert.Equal(kihon1, kihon.GetProperty("KIHON1").GetString())
         Assert.Equal("k2", kihon.GetProperty("KIHON2").GetString())
         Assert.Equal({"a", "b"}, Texts(kihon.GetProperty("MEISAI"), "MEISAI1"))
+        ' A body without a MEISAI list stores the master alone.
+        Dim bare = Unique()
+        Assert.Equal(HttpStatusCode.NoContent, Send("POST", "api/RestService", New With {.KIHON1 = bare}).StatusCode)
+        Assert.Equal(0, LinesOf(Search(kihon1:=bare)(0).GetProperty("KIHON_SEQ").GetInt32()).GetArrayLength())
     End Sub
 
     <Fact>
@@ -15,6 +19,7 @@ Public Class RestServiceTests
         Dim meisai = LinesOf(id)
         Assert.Equal({"a", "b", "c"}, Texts(meisai, "MEISAI1"))
         Assert.All(Texts(meisai, "KIHON_SEQ"), Sub(k) Assert.Equal(id.ToString(), k))
+        Assert.Equal(HttpStatusCode.NotFound, Send("GET", "api/RestService/0").StatusCode)
     End Sub
 
     <Fact>
@@ -28,6 +33,11 @@ Public Class RestServiceTests
         Assert.Equal(HttpStatusCode.NoContent, Send("PUT", "api/RestService", body).StatusCode)
         Dim kihon = GetJson($"api/RestService/{id}")
         Assert.Equal("changed", kihon.GetProperty("KIHON1").GetString())
+        Assert.Equal({"a2", "c", "d"}, Texts(kihon.GetProperty("MEISAI"), "MEISAI1"))
+        ' A body without a MEISAI list changes the master and keeps its lines.
+        Assert.Equal(HttpStatusCode.NoContent, Send("PUT", "api/RestService", New With {.KIHON_SEQ = id, .KIHON1 = "again"}).StatusCode)
+        kihon = GetJson($"api/RestService/{id}")
+        Assert.Equal("again", kihon.GetProperty("KIHON1").GetString())
         Assert.Equal({"a2", "c", "d"}, Texts(kihon.GetProperty("MEISAI"), "MEISAI1"))
     End Sub
 
