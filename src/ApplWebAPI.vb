@@ -100,8 +100,7 @@ Public Class ApplWebAPI
         Using tran As New Transactions.TransactionScope
             Using db As New WebAPIEntities
                 'HEADER
-                Dim kihon1 As New KIHON_DATA
-                kihon1 = db.KIHON_DATA.Where(Function(k) k.KIHON_SEQ = cls.KIHON_SEQ).FirstOrDefault
+                Dim kihon1 As KIHON_DATA = db.KIHON_DATA.Where(Function(k) k.KIHON_SEQ = cls.KIHON_SEQ).FirstOrDefault
                 If kihon1 Is Nothing Then Throw New HttpResponseException(Net.HttpStatusCode.NotFound)
                 kihon1.KIHON1 = cls.KIHON1
                 kihon1.KIHON2 = cls.KIHON2
@@ -110,7 +109,7 @@ Public Class ApplWebAPI
 
                 '明細。
                 For Each m As clsMeisaiData In If(cls.MEISAI, New List(Of clsMeisaiData))
-                    Dim meisai1 As New MEISAI_DATA
+                    Dim meisai1 As MEISAI_DATA
                     If m.STATUS = "ADD" Then
                         meisai1 = New MEISAI_DATA
 
